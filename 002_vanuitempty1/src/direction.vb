@@ -1,0 +1,24 @@
+Module direction
+    Sub main()
+        Dim app As Object
+        Dim [Set] As Object
+        Dim sel As Object
+        Dim x As Double, y As Object, z As Object
+        ' Needs an already running instance to attach to.
+        app = GetObject(, "femap.model")
+        [Set] = app.feSet
+        sel = [Set].Select(8, True, "Select Elements")
+        ' Result 2 means cancelled; End stops the program at once, skipping the flip and redraw.
+        If sel = 2 Then
+            End
+        End If
+        y = Nothing
+        z = Nothing
+        sel = app.feVectorPick("Select desired direction.", True, x, y, z)
+        If sel = 2 Then
+            End
+        End If
+        sel = app.feCheckElemNormal([Set].ID, 0, True, True, False, z)
+        sel = app.feViewRegenerate(app.Info_ActiveID(24))
+    End Sub
+End Module
