@@ -2,7 +2,7 @@ Imports System.Math
 
 Module prevgroup
 
-    Sub mains()
+    Sub main()
         Dim App As Object
         App = GetObject(, "femap.model")
         Dim ActiveView As Integer
