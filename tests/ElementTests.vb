@@ -46,8 +46,7 @@ Public Class ElementTests
         Assert.Equal("2", run.Value("//elem[@id=2]/@propID"))
         Assert.Equal("5", run.Value("//elem[@id=2]/@type"))
         ' The view snaps to 90 0 0, whose outward direction is -y.
-        Dim orient = run.Numbers("//elem[@id=1]/@orient")
-        Assert.Equal({0.0, -1, 0}, orient.Select(Function(c) Math.Round(c, 9)))
+        Assert.Equal({0.0, -1, 0}, run.Numbers("//elem[@id=1]/@orient"))
         Assert.Equal(2, run.Lines().Count(Function(l) l = "Select Nodes"))
     End Sub
 

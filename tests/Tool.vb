@@ -40,8 +40,9 @@ Class Tool
         Return Model.SelectSingleNode(xpath)?.Value
     End Function
 
+    ' The numbers of a list, or of a vector's entity:value pairs, rounded to five decimals.
     Function Numbers(xpath As String) As Double()
-        Return Value(xpath).Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(n) Double.Parse(n, Globalization.CultureInfo.InvariantCulture)).ToArray()
+        Return Value(xpath).Split({" "c, ":"c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(n) Math.Round(Double.Parse(n, Globalization.CultureInfo.InvariantCulture), 5)).ToArray()
     End Function
 
     Function Unchanged(model As String) As Boolean

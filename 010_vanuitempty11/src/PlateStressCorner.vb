@@ -1,6 +1,6 @@
 Imports femap
 
-Module platestresscorner
+Public Module platestresscorner
 
 
     Public Sub CornerIni(ByVal VecTitle, ByVal VecID, app, op, Outid)
