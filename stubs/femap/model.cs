@@ -39,8 +39,9 @@ namespace femap
         internal void Save() => doc.Save(path);
         internal static string Kind(int type) => ((zDataType)type).ToString().Substring(3).ToLowerInvariant();
         internal static IEnumerable<XmlElement> All(XmlNode parent, string kind) => parent.SelectNodes(kind).Cast<XmlElement>();
-        internal static IEnumerable<int> IDs(XmlNode parent, string kind) => All(parent, kind).Select(e => (int)Num(e.GetAttribute("id")));
-        internal static XmlElement Find(XmlNode parent, string kind, int id) => All(parent, kind).FirstOrDefault(e => (int)Num(e.GetAttribute("id")) == id);
+        static int Id(XmlElement e) => (int)Num(e.GetAttribute("id"));
+        internal static IEnumerable<int> IDs(XmlNode parent, string kind) => All(parent, kind).Select(Id);
+        internal static XmlElement Find(XmlNode parent, string kind, int id) => All(parent, kind).FirstOrDefault(e => Id(e) == id);
         XmlElement Named(string kind, string name) => All(Root, kind).FirstOrDefault(e => e.GetAttribute("name") == name);
         XmlElement Child(string name) => Root[name] ?? (XmlElement)Root.AppendChild(doc.CreateElement(name));
 
@@ -49,14 +50,18 @@ namespace femap
         internal static double[] Vec(object list) => ((IEnumerable)list).Cast<object>().Select(Convert.ToDouble).ToArray();
         internal static string Text(object v) => v is double d ? d.ToString("R", CultureInfo.InvariantCulture) : Convert.ToString(v, CultureInfo.InvariantCulture);
 
-        XmlElement Add(XmlNode parent, string kind, params object[] attributes)
+        // Sets the name and value pairs on the element and saves; fails where there is no element.
+        int Write(XmlElement e, params object[] attributes)
         {
-            XmlElement e = (XmlElement)parent.AppendChild(doc.CreateElement(kind));
+            if (e == null) return 0;
             for (int i = 0; i < attributes.Length; i += 2)
                 e.SetAttribute((string)attributes[i], Text(attributes[i + 1]));
             Save();
-            return e;
+            return -1;
         }
+
+        int Add(XmlNode parent, string kind, params object[] attributes) =>
+            Write((XmlElement)parent.AppendChild(doc.CreateElement(kind)), attributes);
 
         int Remove(XmlElement e)
         {
@@ -68,11 +73,7 @@ namespace femap
 
         internal int ActiveID(int type) => (int)Num(Child("active").GetAttribute(Kind(type)));
 
-        internal void SetActiveID(int type, int id)
-        {
-            Child("active").SetAttribute(Kind(type), Text(id));
-            Save();
-        }
+        internal void SetActiveID(int type, int id) => Write(Child("active"), Kind(type), id);
 
         public Idx Info_ActiveID => new Idx(type => ActiveID(type), (type, id) => SetActiveID(type, Convert.ToInt32(id)));
 
@@ -233,31 +234,25 @@ namespace femap
         public string Pref_StartupProg
         {
             get => Child("preferences").GetAttribute("startupprog");
-            set { Child("preferences").SetAttribute("startupprog", value); Save(); }
+            set => Write(Child("preferences"), "startupprog", value);
         }
 
         public bool Pref_RunProgNewModels
         {
             get => Child("preferences").GetAttribute("runprognewmodels") == "True";
-            set { Child("preferences").SetAttribute("runprognewmodels", Text(value)); Save(); }
+            set => Write(Child("preferences"), "runprognewmodels", value);
         }
 
         public int feDeleteToolbar(string name) => Remove(Named("toolbar", name));
 
-        public int feAddToolbar(string name, int dock)
-        {
-            if (Named("toolbar", name) != null) return 0;
-            Add(Root, "toolbar", "name", name);
-            return -1;
-        }
+        public int feAddToolbar(string name, int dock) => Named("toolbar", name) != null ? 0 : Add(Root, "toolbar", "name", name);
 
         public int feDeleteUserCommand(string name) => Remove(Named("usercommand", name));
 
         public int feAddUserCommand(string name, string program, string dir, string args)
         {
             Remove(Named("usercommand", name));
-            Add(Root, "usercommand", "name", name, "program", program, "dir", dir ?? "", "args", args ?? "");
-            return -1;
+            return Add(Root, "usercommand", "name", name, "program", program, "dir", dir, "args", args);
         }
 
         // Each button gets its own ID, handed back through buttonID.
@@ -266,30 +261,14 @@ namespace femap
             XmlElement bar = Named("toolbar", toolbar);
             if (bar == null) return 0;
             buttonID = Root.SelectNodes("//button/@id").Cast<XmlAttribute>().Select(a => (int)Num(a.Value)).DefaultIfEmpty(0).Max() + 1;
-            Add(bar, "button", "id", buttonID, "command", command, "title", title);
-            return -1;
+            return Add(bar, "button", "id", buttonID, "command", command, "title", title);
         }
 
         XmlElement Button(int id) => (XmlElement)Root.SelectSingleNode("toolbar/button[@id='" + id + "']");
 
-        public int feSetToolbarCommandBitmap(int buttonID, string bitmap)
-        {
-            XmlElement button = Button(buttonID);
-            if (button == null) return 0;
-            button.SetAttribute("bitmap", bitmap);
-            Save();
-            return -1;
-        }
+        public int feSetToolbarCommandBitmap(int buttonID, string bitmap) => Write(Button(buttonID), "bitmap", bitmap);
 
-        public int feSetToolbarCommandTitle(string toolbar, int buttonID, string title, string hint, string details)
-        {
-            XmlElement button = Button(buttonID);
-            if (button == null) return 0;
-            button.SetAttribute("title", title);
-            button.SetAttribute("hint", hint);
-            button.SetAttribute("details", details);
-            Save();
-            return -1;
-        }
+        public int feSetToolbarCommandTitle(string toolbar, int buttonID, string title, string hint, string details) =>
+            Write(Button(buttonID), "title", title, "hint", hint, "details", details);
     }
 }
