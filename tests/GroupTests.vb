@@ -21,7 +21,7 @@ Public Class GroupTests
         Assert.Equal("1", New Tool("prevgroup.exe", From(2)).Value("//active/@group"))
         Dim run As New Tool("prevgroup.exe", From(1))
         Assert.Equal("3", run.Value("//active/@group"))
-        Assert.StartsWith("No lower group. ", run.Output)
+        Assert.Equal({"No lower group. The last group will be shown: 3", "three"}, run.Lines().Take(2))
     End Sub
 
     <Theory>

@@ -34,9 +34,9 @@ Module nextgroup
         group1.First
         group1.Get(grn1)
         gr1 = group1.ID
-        op2 = group1.title
         group1.Last
         gr2 = group1.ID
+        op2 = group1.title
         ' Wrap to gr2 only when the starting ID equals the ID read after First and Get.
         If grid1 = gr1 Then
             grn1 = gr2
