@@ -84,7 +84,7 @@ Module stiffener
             'Creating new stiffeners connected to the power axle.
             ys = 0
             xs = 0
-            theTable = femap.feSort
+            theTable = femap.feSet
             theSort = femap.feSort
 
             propid = feProp.Active

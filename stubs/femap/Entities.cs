@@ -263,12 +263,22 @@ namespace femap
         public int Count() => ids.Count;
     }
 
-    // A set whose IDs Sort orders by the values that AddReal gave them.
-    public class SortSet : Set
+    // A list of IDs that Sort orders by the values that AddReal gave them. It has no Select.
+    public class SortSet
     {
+        readonly List<int> ids = new List<int>();
         readonly Dictionary<int, double[]> keys = new Dictionary<int, double[]>();
+        int next;
 
-        internal SortSet(model m) : base(m) { }
+        public int Reset()
+        {
+            next = 0;
+            return -1;
+        }
+
+        public int Next() => next < ids.Count ? ids[next++] : 0;
+
+        public int Count() => ids.Count;
 
         public int AddReal(int id, double r1, double r2, double r3)
         {

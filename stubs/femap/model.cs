@@ -86,7 +86,7 @@ namespace femap
         internal Set SetByID(int id) => sets[id];
 
         public Set feSet => new Set(this);
-        public SortSet feSort => new SortSet(this);
+        public SortSet feSort => new SortSet();
         public Elem feElem => new Elem(this);
         public Node feNode => new Node(this);
         public Prop feProp => new Prop(this);
