@@ -102,26 +102,26 @@ Sub main()
                 rowsel = myelem.Put(eid)
 
             End If
-        End If
 
-        'quad. alle knopen zijn onderling niet gelijk
+            'quad. alle knopen zijn onderling niet gelijk
 
-        If myelem.topology = 2 Then
-            If myelem.Node(0) = myelem.Node(1) Then
-                err = app.feDelete(8, eid * -1)
-                err = app.feAppMessage(1, "element " & eid & " deleted")
+            If myelem.topology = 2 Then
+                If myelem.Node(0) = myelem.Node(1) Then
+                    err = app.feDelete(8, eid * -1)
+                    err = app.feAppMessage(1, "element " & eid & " deleted")
+                End If
+
+                If myelem.Node(1) = myelem.Node(2) Then
+                    err = app.feDelete(8, eid * -1)
+                    err = app.feAppMessage(1, "element " & eid & " deleted")
+                End If
+
+                If myelem.Node(0) = myelem.Node(2) Then
+                    err = app.feDelete(8, eid * -1)
+                    err = app.feAppMessage(1, "element " & eid & " deleted")
+                End If
+
             End If
-
-            If myelem.Node(1) = myelem.Node(2) Then
-                err = app.feDelete(8, eid * -1)
-                err = app.feAppMessage(1, "element " & eid & " deleted")
-            End If
-
-            If myelem.Node(0) = myelem.Node(2) Then
-                err = app.feDelete(8, eid * -1)
-                err = app.feAppMessage(1, "element " & eid & " deleted")
-            End If
-
         End If
 
     Next i
