@@ -80,6 +80,8 @@ Module solidgroup
         retval = feGroup.SetAddOpt(5, feSurfSet.ID, 1)
         ' Put writes back under the same active ID that Get read.
         retval = feGroup.Put(femap.Info_ActiveID(24))
+        retval = femap.feAppGetActiveView(vpt)
+        retval = feView.Get(vpt)
         retval = feView.Put(vpt)
         retval = feView.Regenerate
         retval = feView.redraw
