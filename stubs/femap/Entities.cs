@@ -200,12 +200,27 @@ namespace femap
         }
     }
 
-    // A set of IDs, in ascending order; the model knows each set by its ID.
-    public class Set
+    // A list of IDs that Reset and Next step through.
+    public class IdList
     {
-        readonly model m;
         internal readonly List<int> ids = new List<int>();
         int next;
+
+        public int Reset()
+        {
+            next = 0;
+            return -1;
+        }
+
+        public int Next() => next < ids.Count ? ids[next++] : 0;
+
+        public int Count() => ids.Count;
+    }
+
+    // A set of IDs, in ascending order; the model knows each set by its ID.
+    public class Set : IdList
+    {
+        readonly model m;
 
         internal Set(model m)
         {
@@ -246,39 +261,17 @@ namespace femap
         // Adds the ID where an entity of that type has it.
         public int AddRule(int id, int type) => model.Find(m.Root, model.Kind(type), id) == null ? 0 : Add(id);
 
-        public int Reset()
-        {
-            next = 0;
-            return -1;
-        }
-
-        public int Next() => next < ids.Count ? ids[next++] : 0;
-
         public int First()
         {
             Reset();
             return Next();
         }
-
-        public int Count() => ids.Count;
     }
 
     // A list of IDs that Sort orders by the values that AddReal gave them. It has no Select.
-    public class SortSet
+    public class SortSet : IdList
     {
-        readonly List<int> ids = new List<int>();
         readonly Dictionary<int, double[]> keys = new Dictionary<int, double[]>();
-        int next;
-
-        public int Reset()
-        {
-            next = 0;
-            return -1;
-        }
-
-        public int Next() => next < ids.Count ? ids[next++] : 0;
-
-        public int Count() => ids.Count;
 
         public int AddReal(int id, double r1, double r2, double r3)
         {
