@@ -2,6 +2,7 @@ Imports System.Math
 
 Module prevgroup
 
+    <STAThread()>
     Sub main()
         Dim App As Object
         App = GetObject(, "femap.model")
@@ -26,23 +27,23 @@ Module prevgroup
         ' Keep the starting ID, since grn1 is overwritten below.
         grid1 = grn1
         group1.Get(grn1)
-        ' This module steps forward with NextID.
-        grn1 = group1.NextID
+        ' This module steps backward with prevID.
+        grn1 = group1.prevID
         group1.Get(grn1)
         op1 = group1.title
         group1.First
         group1.Get(grn1)
         gr1 = group1.ID
-        op2 = group1.title
         group1.Last
         gr2 = group1.ID
-        ' Wrap to gr1 only when the starting ID equals the ID read after Last.
-        If grid1 = gr2 Then
-            grn1 = gr1
-            res = App.feAppMessage(2, "No higher group. The first  group will be shown: " & grn1)
+        op2 = group1.title
+        ' Wrap to gr2 only when the starting ID equals the ID read after First and Get.
+        If grid1 = gr1 Then
+            grn1 = gr2
+            res = App.feAppMessage(2, "No lower group. The last group will be shown: " & grn1)
             res = App.feAppMessage(1, op2)
         Else
-            res = App.feAppMessage(2, "The next group  is number " & grn1)
+            res = App.feAppMessage(2, "The previous group is number " & grn1)
             res = App.feAppMessage(1, op1)
         End If
         ' Store the new ID before Put and Regenerate so the redraw uses it.
