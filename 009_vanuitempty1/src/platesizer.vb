@@ -39,9 +39,9 @@ Module platesizer
         Dim number_of_element_length As Long = 5
         Dim pi As Double = 3.14159265359
         Dim max_freq As Double = 100
-        Dim wave_length As Double
+        Dim angular_frequency As Double
         Dim alpha As Double
-        Dim k As Double
+        Dim wave_length As Double
 
         Dim element_count As Long
         Dim count As Long
@@ -73,9 +73,8 @@ Module platesizer
         rc = feapp.feAppMessage(1, "4, Ratio of the present element size and the ideal element size.")
         rc = feapp.feAppMessage(1, "5, The maximum allowable frequency to analyse with the elements.")
 
-        ' Despite its name, this holds the angular frequency ω in rad/s, not a length. For
-        ' example, 100 Hz gives about 628.3.
-        wave_length = 2 * pi * max_freq
+        ' The angular frequency ω in rad/s. For example, 100 Hz gives about 628.3.
+        angular_frequency = 2 * pi * max_freq
 
         feOutputSet.ID = object_id
         result = feOutputSet.Exist(object_id)
@@ -189,14 +188,14 @@ Module platesizer
 
             ' In VB the / operator always returns Double, so 1 / 4 is 0.25 and this is a fourth
             ' root: the bending wavenumber (ω²ρt/D)^(1/4).
-            alpha = Math.Pow(Math.Pow(wave_length, 2) * matl_density * t / prop_Istar, 1 / 4)
+            alpha = Math.Pow(Math.Pow(angular_frequency, 2) * matl_density * t / prop_Istar, 1 / 4)
 
             t_list(i - 1) = feProp.pval(0)
 
-            ' k holds the bending wavelength 2π/α, and the ideal length is a fifth of it. If α is
-            ' 10 per metre, k is about 0.628 m and the ideal length is about 0.126 m.
-            k = 2 * pi / alpha
-            ideal_length_list(i - 1) = k / number_of_element_length
+            ' The bending wavelength is 2π/α, and the ideal length is a fifth of it. If α is
+            ' 10 per metre, the wavelength is about 0.628 m and the ideal length is about 0.126 m.
+            wave_length = 2 * pi / alpha
+            ideal_length_list(i - 1) = wave_length / number_of_element_length
 
             size_ratio_list(i - 1) = distance / ideal_length_list(i - 1)
 
