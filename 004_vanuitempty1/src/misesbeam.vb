@@ -5,22 +5,22 @@ Module misesbeam
 
         Dim MyModel
         MyModel = GetObject(, "femap.model")
-        dim feOutput,feBeamCalculator,feSet,feSetInit
+        dim feOutput,feAllOutputSets,feSet,feSetInit
 
-        Dim lOutputVector As Long
-        Dim oOutputVectors, oReturn, oReturnX, oReturnY
+        Dim lOutputSetType As Long
+        Dim oEndA, oEndB
         Dim lReturn As Long
         Dim i
         Dim MyBeamCal As femap.BeamCalculator
         Dim lCnt, lIndex, lIndexB As Integer
         Dim obVonMisesA, obVonMisesB, obAreaA, obAreaB, obMomentA, obMomentB As Object
-        Dim oNeckA, oNeckB As Object
+        Dim oElemIDs, oElemIDsB As Object
         Dim ctr As Long
         feOutput = MyModel.feOutput
         feSetInit = MyModel.feSet
 
         ctr = 0
-        lOutputVector = 28
+        lOutputSetType = 28
         Dim oOutputSet,oSet As Object
         Dim lSet As Long
         
@@ -31,7 +31,7 @@ Module misesbeam
         End If
         lSet = oOutputSet.Active
         'Open select window with given options
-        lReturn = oSet.Select(lOutputVector, True, "Select Output Set(s) ")
+        lReturn = oSet.Select(lOutputSetType, True, "Select Output Set(s) ")
         'Cancel out of macro is cancel button pushed
         If lReturn = 2 Then
             End
@@ -56,34 +56,34 @@ Module misesbeam
             oOutputSet.ID = lSet
             lReturn = oOutputSet.Get(lSet)
             feOutput.setid = lSet
-            oNeckA = Nothing
-            oNeckB = Nothing
-            ' Reads vector 3014 only for its element list. lCnt and oNeckA set the elements and
+            oElemIDs = Nothing
+            oElemIDsB = Nothing
+            ' Reads vector 3014 only for its element list. lCnt and oElemIDs set the elements and
             ' their order for both new vectors.
             feOutput.Get(3014)
-            oReturnX = Nothing
-            oReturnY = Nothing
-            feOutput.GetOutputList(lCnt, oNeckA, oReturnX)
-            oNeckA = Nothing
+            oEndA = Nothing
+            oEndB = Nothing
+            feOutput.GetOutputList(lCnt, oElemIDs, oEndA)
+            oElemIDs = Nothing
             ' The second read gives a separate value array of the same length, so End A and End B
             ' results never share storage.
-            feOutput.GetOutputList(lCnt, oNeckA, oReturnY)
+            feOutput.GetOutputList(lCnt, oElemIDs, oEndB)
             oOutputSet.ID = lSet
             lReturn = oOutputSet.Get(lSet)
             'beams
             MyBeamCal = MyModel.feBeamCalculator
-            feBeamCalculator = MyModel.feSet
+            feAllOutputSets = MyModel.feSet
             feset = MyModel.feSet
-            feBeamCalculator.AddAll(28)
+            feAllOutputSets.AddAll(28)
             feSet.AddRule(5, 24)
-            ' Position 0 fills oReturnX, written as vector 3001 "EndA". Position 1 below fills
-            ' oReturnY, written as 3002 "EndB".
+            ' Position 0 fills oEndA, written as vector 3001 "EndA". Position 1 below fills
+            ' oEndB, written as 3002 "EndB".
             MyBeamCal.Position = 0
             MyBeamCal.MeshFactor = 1
             feSet.Reset()
             Dim ctrB As Long
             For lIndex = 0 To lCnt - 1
-                MyBeamCal.Element = oNeckA(lIndex)
+                MyBeamCal.Element = oElemIDs(lIndex)
                 obVonMisesA = Nothing
                 obAreaA = Nothing
                 obVonMisesB = Nothing
@@ -97,9 +97,9 @@ Module misesbeam
                                                   obVonMisesA, obAreaA, obVonMisesB, obMomentA,
                                                  obAreaB, obMomentB)
                 If lReturn = -1 Then
-                    oReturnX(lIndex) = obVonMisesB(0)
+                    oEndA(lIndex) = obVonMisesB(0)
                 Else
-                    oReturnX(lIndex) = -1.0
+                    oEndA(lIndex) = -1.0
                     ' Counted only while handling the first output set, so an element without a
                     ' shape adds one to ctr however many sets are chosen.
                     If i = 1 Then ctr = ctr + 1 'count each beam with no proper cross section once
@@ -109,7 +109,7 @@ Module misesbeam
             MyBeamCal.Position = 1
             feSet.Reset()
             For lIndexB = 0 To lCnt - 1
-                MyBeamCal.Element = oNeckA(lIndexB)
+                MyBeamCal.Element = oElemIDs(lIndexB)
                 obVonMisesA = Nothing
                 obAreaA = Nothing
                 obVonMisesB = Nothing
@@ -122,9 +122,9 @@ Module misesbeam
                                                 obAreaB, obMomentB)
 
                 If lReturn = -1 Then
-                    oReturnY(lIndexB) = obVonMisesB(0)
+                    oEndB(lIndexB) = obVonMisesB(0)
                 Else
-                   oReturnY(lIndexB) = -1.0
+                   oEndB(lIndexB) = -1.0
                 End If
             Next lIndexB
 
@@ -140,7 +140,7 @@ Module misesbeam
                     feOutput.nonlinear = True
                     feOutput.hascomponent = 3
                     feOutput.centroidtotal = True
-            feOutput.putoutputlist(lCnt, oNeckA, oReturnX)
+            feOutput.putoutputlist(lCnt, oElemIDs, oEndA)
             ' Stored in the set given by feOutput.setid, so that must be the current lSet.
             feOutput.Put(feOutput.ID)
 
@@ -153,7 +153,7 @@ Module misesbeam
             feOutput.nonlinear = True
             feOutput.hascomponent = 3
             feOutput.centroidtotal = True
-            feOutput.putoutputlist(lCnt, oNeckA,oreturnY)
+            feOutput.putoutputlist(lCnt, oElemIDs,oEndB)
             feOutput.Put(feOutput.ID)
             ' Saves the output set after both vectors are added to it.
             oOutputSet.Put(lSet)
