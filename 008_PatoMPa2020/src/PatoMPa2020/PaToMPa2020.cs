@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.CompilerServices;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 
@@ -8,32 +7,31 @@ namespace PatoMPa2020
     [StandardModule]
     internal sealed class PaToMPa2020
     {
-        [MethodImpl(MethodImplOptions.NoOptimization | MethodImplOptions.NoInlining)]
         [STAThread]
         public static void Main()
         {
             femap.model model = (femap.model)Interaction.GetObject(null, "femap.model");
-            femap.Set setOutputSets = model.feSet;
-            femap.Set setOutputSetsActive = model.feSet;
+            femap.Set setVectors = model.feSet;
+            femap.Set setSelectedOutputSets = model.feSet;
             femap.Results femapResultsDB = model.feResults;
-            int resultOption = (int)setOutputSetsActive.Select(femap.zDataType.FT_OUT_CASE, true,
+            int resultOption = (int)setSelectedOutputSets.Select(femap.zDataType.FT_OUT_CASE, true,
                 "Select Output Set(s) To Convert From Pa to MPa");
             
             if (resultOption == 2)
             {
-                var _ = model.feAppMessage(femap.zMessageColor.FCM_HIGHLIGHT, "Output Set Selection Cancelled. Program Stopped.");
+                model.feAppMessage(femap.zMessageColor.FCM_HIGHLIGHT, "Output Set Selection Cancelled. Program Stopped.");
                 ProjectData.EndApp();
             }
             
-            setOutputSetsActive.Reset();
+            setSelectedOutputSets.Reset();
             femap.OutputSet outputSet = model.feOutputSet;
             const string suffix = " [MPa]";
             int countCompleted = 0;     
             resultOption = (int)model.feAppMessage(femap.zMessageColor.FCM_HIGHLIGHT, "Running Program, Please Wait...");
-            int countActive = setOutputSetsActive.Count();
+            int countActive = setSelectedOutputSets.Count();
             for (int i = 1; i <= countActive; i++)
             {
-                long indexOS = setOutputSetsActive.Next();
+                long indexOS = setSelectedOutputSets.Next();
                 outputSet.Get((int)indexOS);
                 outputSet.Active = (int)indexOS;
                 string title = outputSet.title;
@@ -46,33 +44,32 @@ namespace PatoMPa2020
                 else
                 {
                     model.feAppMessage(femap.zMessageColor.FCM_HIGHLIGHT, "Working on Output Set " + Conversions.ToString(indexOS) + "...");
-                    resultOption = (int)femapResultsDB.VectorsV2((int)indexOS, setOutputSets.ID, true);
-                    setOutputSets.Reset();
-                    long countOutputSets = setOutputSets.Count();
-                    for (int j = 1; j <= countOutputSets; j++)
+                    resultOption = (int)femapResultsDB.VectorsV2((int)indexOS, setVectors.ID, true);
+                    setVectors.Reset();
+                    long countVectors = setVectors.Count();
+                    for (int j = 1; j <= countVectors; j++)
                     {
-                        long indexTargetOS = setOutputSets.Next();
+                        long indexVector = setVectors.Next();
                         femapResultsDB.clear();
                         int getDataType = 0;
-                        resultOption = (int)femapResultsDB.VectorInfoV2((int)indexOS, (int)indexTargetOS, out var _,
+                        resultOption = (int)femapResultsDB.VectorInfoV2((int)indexOS, (int)indexVector, out var _,
                             out femap.zOutputType outputType, out var _, out var _,
                             out getDataType);
                         if (outputType == femap.zOutputType.FOT_STRESS)
                         {
                             object getColumn = null;
-                            resultOption = (int)femapResultsDB.AddColumnV2((int)indexOS, (int)indexTargetOS, false,
+                            resultOption = (int)femapResultsDB.AddColumnV2((int)indexOS, (int)indexVector, false,
                                 out getDataType, out getColumn);
                             resultOption = (int)femapResultsDB.Populate();
-                            object getColumnsValues = null;
-                            object getColumnsValuesScale = null;
+                            object getColumnIDs = null;
+                            object getColumnValues = null;
                             resultOption = (int)femapResultsDB.GetColumn(Conversions.ToInteger(NewLateBinding.LateIndexGet(getColumn, new object[]{0}, null)),
-                                out getColumnsValues, out getColumnsValuesScale);
+                                out getColumnIDs, out getColumnValues);
                             int numberOfRows = femapResultsDB.NumberOfRows();
                             for (int k = 1; k <= numberOfRows; k++)
-                                NewLateBinding.LateIndexSet(getColumnsValuesScale, new[]{k - 1, Operators.MultiplyObject(NewLateBinding.LateIndexGet(getColumnsValuesScale, new object[]{k - 1}, null), 1.0E-06)}, null);
+                                NewLateBinding.LateIndexSet(getColumnValues, new[]{k - 1, Operators.MultiplyObject(NewLateBinding.LateIndexGet(getColumnValues, new object[]{k - 1}, null), 1.0E-06)}, null);
                             femapResultsDB.SetColumn(Conversions.ToInteger(NewLateBinding.LateIndexGet(getColumn, new object[]{0}, null)), femapResultsDB.NumberOfRows(),
-                                RuntimeHelpers.GetObjectValue(getColumnsValues),
-                                RuntimeHelpers.GetObjectValue(getColumnsValuesScale));
+                                getColumnIDs, getColumnValues);
                             femapResultsDB.Save();
                         }
                     }
