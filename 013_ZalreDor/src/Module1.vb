@@ -29,16 +29,16 @@ Module Module1
         Dim extention As String
         Dim nBMP As Long
 
-        ' Both branches set nBMP to 16, the loop count for registration. It must not exceed
+        ' Both branches set nBMP, the loop count for registration, to nCmds. It must not exceed
         ' nCmds, or the loop indexes past the arrays.
         If flag Then
             'use the bas file:
             extention = ".bas"
-            nBMP = 16
+            nBMP = nCmds
         Else
             'use the exe file:
             extention = ".exe"
-            nBMP = 16
+            nBMP = nCmds
         End If
         dfolder = Nothing 'initialize
 
