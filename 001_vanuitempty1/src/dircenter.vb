@@ -75,13 +75,13 @@ Module dircenter
                 vec(0) = x(0) - center(0)
                 vec(1) = y(0) - center(1)
                 vec(2) = z(0) - center(2)
-                Dim temp As Boolean
+                Dim flip As Boolean
                 ' Negative dot product of the face normal (nodes 0-1-2) with the vector from the
                 ' centre to node 0 means the normal points toward the centre. Example: centre
                 ' (0,0,0), node 0 at (1,0,0), normal (-1,0,0) gives -1, so the element is flipped.
-                temp = (c1 * vec(0)) + (c2 * vec(1)) + (c3 * vec(2)) < 0
+                flip = (c1 * vec(0)) + (c2 * vec(1)) + (c3 * vec(2)) < 0
 
-                If temp = True Then 'checken of de hoek goed is
+                If flip = True Then 'checken of de hoek goed is
                     'punten omwisselen
                     cnt1 = cnt1 + 1 'aantal omgedraaide elements tellen
                     ' Which two nodes are swapped depends on the topology value.
