@@ -3,7 +3,7 @@ Module direction
         Dim app As Object
         Dim [Set] As Object
         Dim sel As Object
-        Dim x As Double, y As Object, z As Object
+        Dim vecLength As Double, vecBase As Object, vecDir As Object
         ' Needs an already running instance to attach to.
         app = GetObject(, "femap.model")
         [Set] = app.feSet
@@ -12,13 +12,13 @@ Module direction
         If sel = 2 Then
             End
         End If
-        y = Nothing
-        z = Nothing
-        sel = app.feVectorPick("Select desired direction.", True, x, y, z)
+        vecBase = Nothing
+        vecDir = Nothing
+        sel = app.feVectorPick("Select desired direction.", True, vecLength, vecBase, vecDir)
         If sel = 2 Then
             End
         End If
-        sel = app.feCheckElemNormal([Set].ID, 0, True, True, False, z)
+        sel = app.feCheckElemNormal([Set].ID, 0, True, True, False, vecDir)
         sel = app.feViewRegenerate(app.Info_ActiveID(24))
     End Sub
 End Module
