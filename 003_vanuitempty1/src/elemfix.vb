@@ -5,7 +5,6 @@ Sub main()
 
     Dim iRetCode As Object
     Dim i, cnt As Long
-    Dim rowsel As Object
     Dim myelem As Object
     Dim err As Object
     Dim eid As Long
@@ -26,7 +25,7 @@ Sub main()
 
     For i = 1 To cnt
         eid = sel.Next
-        rowsel = myelem.Get(eid)
+        iRetCode = myelem.Get(eid)
 
         'steken zijn alle nodes onderling niet gelijk;
         If myelem.topology = 2 Then
@@ -65,27 +64,27 @@ Sub main()
                 myelem.Node(1) = myelem.Node(2)
                 myelem.Node(2) = myelem.Node(3)
                 myelem.Node(3) = 0
-                rowsel = myelem.Put(eid)
+                iRetCode = myelem.Put(eid)
 
             ElseIf myelem.Node(1) = myelem.Node(2) Then
                 err = app.feAppMessage(1, "12")
                 myelem.topology = 2
                 myelem.Node(2) = myelem.Node(3)
                 myelem.Node(3) = 0
-                rowsel = myelem.Put(eid)
+                iRetCode = myelem.Put(eid)
 
             ElseIf myelem.Node(2) = myelem.Node(3) Then
                 err = app.feAppMessage(1, "23")
                 myelem.topology = 2
                 myelem.Node(3) = 0
-                rowsel = myelem.Put(eid)
+                iRetCode = myelem.Put(eid)
 
             ElseIf myelem.Node(3) = myelem.Node(0) Then
                 err = app.feAppMessage(1, "30")
                 myelem.topology = 2
                 ' Node 3 repeats node 0, so dropping it leaves nodes 0,1,2.
                 myelem.Node(3) = 0
-                rowsel = myelem.Put(eid)
+                iRetCode = myelem.Put(eid)
 
             ElseIf myelem.Node(0) = myelem.Node(2) Then
                 err = app.feAppMessage(1, "02")
@@ -93,13 +92,13 @@ Sub main()
                 ' Node 2 repeats node 0, so node 3 moves into its place.
                 myelem.Node(2) = myelem.Node(3)
                 myelem.Node(3) = 0
-                rowsel = myelem.Put(eid)
+                iRetCode = myelem.Put(eid)
 
             ElseIf myelem.Node(1) = myelem.Node(3) Then
                 err = app.feAppMessage(1, "13")
                 myelem.topology = 2
                 myelem.Node(3) = 0
-                rowsel = myelem.Put(eid)
+                iRetCode = myelem.Put(eid)
 
             End If
 
