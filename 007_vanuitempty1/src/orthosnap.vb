@@ -1,15 +1,15 @@
 Module orthosnap
 
     Sub main()
-        Dim App As Object        'AccessFEMAP_GoesInMain
+        Dim App As Object
         ' Attaches to an already running FEMAP session and raises an error if none is open.
         App = GetObject(, "femap.model")
-        Dim i As Integer, stat As Object, out As Integer
+        Dim i As Integer, stat As Object, viewID As Integer
         Dim view As Object
 
         view = App.feView          'Set view object
-        stat = App.feAppGetActiveView(out)
-        stat = view.Get(out)
+        stat = App.feAppGetActiveView(viewID)
+        stat = view.Get(viewID)
 
         ' Snaps each angle to the nearest multiple of 90; boundaries round up, so 45 gives 90 and
         ' -135 gives -90.
@@ -26,7 +26,7 @@ Module orthosnap
                 view.rotation(i) = 180
             End If
         Next
-        stat = view.Put(out)
+        stat = view.Put(viewID)
         stat = App.Regenerate
 
     End Sub
