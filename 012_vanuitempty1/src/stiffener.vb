@@ -15,7 +15,7 @@ Module stiffener
         Dim theTable, theSort As Object
         Dim theViewAsMat As Object
         Dim theAxisDirectionMat(2) As Object
-        Dim element As Long
+        Dim selectCode As Long
         Dim viewID As Integer
         Dim n, nodeID, next1, next2, ElemID As Long
         Dim x1, y1, z1 As Double 'X,Y,Z coordinates of nodes
@@ -25,7 +25,7 @@ Module stiffener
         Dim ys, xs As Boolean
 
         ' Starting at -1 makes the loop run at least once.
-        element = -1
+        selectCode = -1
         feview = femap.feView
         feNode = femap.feNode
         feElem = femap.feElem
@@ -35,7 +35,7 @@ Module stiffener
         retCode = femap.feAppGetActiveView(viewID)
 
         'Repeats as long as the user keeps selecting nodes
-        Do While element = -1
+        Do While selectCode = -1
             ' The view is read again on each pass, so rotation changes made between selections are
             ' picked up.
             retCode = feview.Get(viewID)
@@ -97,9 +97,9 @@ Module stiffener
                 End
             End If
 
-            element = theTable.Select(7, True, "Select Nodes")
+            selectCode = theTable.Select(7, True, "Select Nodes")
             ' A return of 2 ends the macro. Only a return of -1 lets the loop ask for nodes again.
-            If element = 2 Then End
+            If selectCode = 2 Then End
 
             'Finding out direction of stiffeners
             n = theTable.count
